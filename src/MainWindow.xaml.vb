@@ -142,11 +142,6 @@ Public Class MainWindow
         Else
             BtnStart.IsEnabled = True
         End If
-        ' Label6 is read here, before the loop below fills it from the activation text.
-        ' SnapshotWindow receives its content as it stands at this point.
-        mSnapshotWindow = New SnapshotWindow(mPrivateKeyPath, mInputPath, mOutputPath, mGDLPath, mTimerInterval, Label6.Content)
-        ' Marked done so the first timer tick is allowed to start an export.
-        mSnapshotWindow.isDone = True
         Dim sConnection As String = LblMac.Content.ToString()
         Dim NewLineStr() As Char = New Char(0) {}
         NewLineStr(0) = System.Environment.NewLine
@@ -206,6 +201,10 @@ Public Class MainWindow
 
             End If
         Next
+        ' Created once the loop above has filled Label6 from the activation text.
+        mSnapshotWindow = New SnapshotWindow(mPrivateKeyPath, mInputPath, mOutputPath, mGDLPath, mTimerInterval, Label6.Content)
+        ' Marked done so the first timer tick is allowed to start an export.
+        mSnapshotWindow.isDone = True
 
         ' In ENCRYPTION mode the run starts unattended. Without activation, CloseApp closes the
         ' window, because that mode always closes.
@@ -301,7 +300,8 @@ Public Class MainWindow
                     ' The label shows the counter plus one: counter 4 of total 10 reads [5/10].
                     lblFile.Content = mABBAspect.AspectCategory.Name & "]" & "[" & (mDicAspectCount(mCkeckedAspectCategoryName) + 1).ToString() & "/" & mAspectTotal & "][" & mABBObject.[Name] & "]" & mABBAspect.Name
                 Else
-                    mDicAspectCount(mCkeckedAspectCategoryName) = 0
+                    ' Above 6, so GetAspectCount passes over the finished category.
+                    mDicAspectCount(mCkeckedAspectCategoryName) = 500
                     GetAspectCount()
                     If mCkeckedAspectCategoryName <> "" Then
                         mDicAspectCount(mCkeckedAspectCategoryName) = mDicAspectCount(mCkeckedAspectCategoryName) + 1
@@ -373,7 +373,7 @@ Public Class MainWindow
 
     Private Sub ShowRunState()
 
-        If (bInManualActivation) Then
+        If (Not bInManualActivation) Then
             BtnStart.Content = "Start"
             lblStop.Visibility = Visibility.Visible
             lblRunning.Visibility = Visibility.Hidden
@@ -429,8 +429,9 @@ Public Class MainWindow
             Next
             ' This block runs only once per session, because bMeetPurchased is set above.
             For Each skey In mDicAspectCategory.Keys
+                ' -1, so the counter that StartChecking raises before use starts at index 0.
                 If mDicAspectCount.ContainsKey(skey) Then
-                    mDicAspectCount(skey) = 500
+                    mDicAspectCount(skey) = -1
                 End If
             Next
 
