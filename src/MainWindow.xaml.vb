@@ -522,8 +522,8 @@ Public Class MainWindow
 
     Private Sub Window_KeyUp(sender As Object, e As Input.KeyEventArgs) Handles Me.KeyUp
 
-        ' A Hidden button clears the buffer, and this key is not recorded.
-        If (BtnHide.Visibility = Visibility.Hidden) Then
+        ' A Visible button clears the buffer, and this key is not recorded.
+        If (BtnHide.Visibility = Visibility.Visible) Then
             mPresskeyStringBuilder = ""
 
         Else
