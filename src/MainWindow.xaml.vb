@@ -73,7 +73,7 @@ Public Class MainWindow
             mTimerInterval = MAX_TIMERDEFALUT
         End If
         If Not Directory.Exists(mAspectCataNamePath) Then
-            Dim mResult = MessageBox.Show("Please check the keyword " & mAspectCataNamePath & "in properties file.")
+            MessageBox.Show("Please check the keyword " & mAspectCataNamePath & "in properties file.")
             Me.Close()
             Return
         End If
@@ -89,20 +89,20 @@ Public Class MainWindow
 
         Try
             If Not Directory.Exists(mInputPath) Then
-                Dim di As DirectoryInfo = Directory.CreateDirectory(mInputPath)
+                Directory.CreateDirectory(mInputPath)
             End If
             If Not Directory.Exists(mOutputPath) Then
-                Dim di As DirectoryInfo = Directory.CreateDirectory(mOutputPath)
+                Directory.CreateDirectory(mOutputPath)
             End If
             If Not Directory.Exists(mGDLPath) Then
                 Directory.CreateDirectory(mGDLPath)
             End If
 
             If Not Directory.Exists(mInputPath & DEFALUT_TEMP) Then
-                Dim di As DirectoryInfo = Directory.CreateDirectory(mInputPath & DEFALUT_TEMP)
+                Directory.CreateDirectory(mInputPath & DEFALUT_TEMP)
             End If
             If Not Directory.Exists(mOutputPath & DEFALUT_TEMP) Then
-                Dim di As DirectoryInfo = Directory.CreateDirectory(mOutputPath & DEFALUT_TEMP)
+                Directory.CreateDirectory(mOutputPath & DEFALUT_TEMP)
             End If
 
             Dim Mac As ArrayList = getMacAddress()
@@ -134,7 +134,7 @@ Public Class MainWindow
             End While
 
         Catch ex As Exception
-            Dim iiResult As Windows.MessageBoxResult = MessageBox.Show(ex.Message)
+            MessageBox.Show(ex.Message)
 
         End Try
         If LblMac.Content = "" Then
@@ -148,7 +148,6 @@ Public Class MainWindow
         Dim strs() As String = sConnection.Split(NewLineStr)
         Dim stCategory As String = ""
         mDicAspectCategory.Clear()
-        iI = 2
         For Each str As String In strs
             If str.Trim().StartsWith(SYSTEM_Name) Then
                 stCategory = SYSTEM_Name
@@ -220,7 +219,7 @@ Public Class MainWindow
         End If
 
 
-        Dim bIsdone As Boolean = mSnapshotWindow.Activate()
+        mSnapshotWindow.Activate()
         mSnapshotWindow.Show()
     End Sub
 
@@ -239,7 +238,6 @@ Public Class MainWindow
                 lAddress.Add(sMacAddress)
             End If
         Next
-        nic = Nothing
         Return lAddress
 
     End Function
@@ -258,7 +256,7 @@ Public Class MainWindow
                 mABBAspects = mABBSystem.AspectCategories(mCkeckedAspectCategoryName).Aspects
                 ' Flags "1" and "2" include inherited aspects. This test must match StartGdl, or
                 ' the count and the indexing will disagree.
-                If mDicAspectCategory(mCkeckedAspectCategoryName) = "1" Or mDicAspectCategory(mCkeckedAspectCategoryName) = ("2") Then
+                If mDicAspectCategory(mCkeckedAspectCategoryName) = "1" Or mDicAspectCategory(mCkeckedAspectCategoryName) = "2" Then
                     mABBAspects.IncludeInheritedAspects(True)
                 Else
                     mABBAspects.IncludeInheritedAspects(False)
@@ -286,7 +284,7 @@ Public Class MainWindow
         End If
         ' Only start the next export when SnapshotWindow has finished the previous one and the run
         ' is active.
-        If (mSnapshotWindow.isDone) = True And bInManualActivation Then
+        If mSnapshotWindow.isDone And bInManualActivation Then
             mABBAspect = Nothing
 
             If mCkeckedAspectCategoryName <> "" Then
@@ -350,7 +348,7 @@ Public Class MainWindow
             For Each Ename In mDicAspectCategory.Keys
                 Try
                     oAspects = mABBSystem.AspectCategories(Ename).Aspects
-                    If mDicAspectCategory(Ename) = "1" Or mDicAspectCategory(Ename) = ("2") Then
+                    If mDicAspectCategory(Ename) = "1" Or mDicAspectCategory(Ename) = "2" Then
                         oAspects.IncludeInheritedAspects(True)
                     Else
                         oAspects.IncludeInheritedAspects(False)
@@ -367,7 +365,6 @@ Public Class MainWindow
 
                 End Try
             Next
-            oAspects = Nothing
         End If
     End Sub
 
@@ -385,9 +382,8 @@ Public Class MainWindow
     End Sub
     Private Sub ActiveGdl()
 
-        ' Comparing a Boolean with 0 gives True only when the flag is False, so this line flips
-        ' the flag on each call: stopped becomes running and running becomes stopped.
-        bInManualActivation = bInManualActivation = 0
+        ' Each call flips the flag: stopped becomes running and running becomes stopped.
+        bInManualActivation = Not bInManualActivation
         ShowRunState()
 
         If Not bMeetPurchased Then
@@ -406,7 +402,7 @@ Public Class MainWindow
                 Try
                     File.Move(sFileDone, sDoneName)
                 Catch exMove As Exception
-                    Dim Result = MessageBox.Show(sFileDone & " is being used by another Process, Please close.")
+                    MessageBox.Show(sFileDone & " is being used by another Process, Please close.")
                 End Try
 
 
@@ -423,7 +419,7 @@ Public Class MainWindow
                 Try
                     File.Move(sFileNameBefore, sFileAftter)
                 Catch exMove As Exception
-                    Dim Result = MessageBox.Show(sFileNameBefore & " is being used by another Process, Please close.")
+                    MessageBox.Show(sFileNameBefore & " is being used by another Process, Please close.")
                 End Try
 
             Next
@@ -462,7 +458,6 @@ Public Class MainWindow
 
     Private Function getProperty() As Dictionary(Of String, String)
         Dim DicResult As New Dictionary(Of String, String)
-        Dim KeyListening As String = "-"
         Dim Sbuilder = ""
 
         ' Arguments are matched by lowercase prefix, and the value is taken at an offset after the
@@ -580,10 +575,9 @@ Public Class MainWindow
             frc.WriteLine(DecyptString)
             frc.Close()
             frc.Dispose()
-            frc = Nothing
         Next
         Me.Cursor = Nothing
-        Dim Result = MessageBox.Show("All files have been decrypted, please read from C:\test\SnapShotGDL\decryptFiles.")
+        MessageBox.Show("All files have been decrypted, please read from C:\test\SnapShotGDL\decryptFiles.")
     End Sub
 
     Private Sub Window_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
