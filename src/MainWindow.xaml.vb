@@ -20,19 +20,19 @@ Public Class MainWindow
     Private mAspectTotal As Integer = 600
     Private mCkeckedAspectCategoryName As String
     Private mTimer As DispatcherTimer
-    Private bInManualActivation As Boolean
+    Private bRunning As Boolean
     Private mSnapshotWindow As SnapshotWindow
-    Private mIAbboMan As IDisposableObjectManager
+    Private mObjectManager As IDisposableObjectManager
     Private mDicProperty As New Dictionary(Of String, String)
-    Private mPresskeyStringBuilder As String = ""
+    Private mPressedKeys As String = ""
     Private mInputPath As String
     Private mOutputPath As String
     Private mGDLPath As String
     Private mDecryptOut As String
-    Private mAspectCataNamePath As String
+    Private mWorkingPath As String
     Private mResultType As String
     Private mPrivateKeyPath As String = DEFALUT_PRIVATEKEY
-    Private mStr2 As String = "<UNLOCK_KEY_SEQUENCE>"
+    Private mUnlockSequence As String = "<UNLOCK_KEY_SEQUENCE>"
     Private mAesPassword As String = AES_PASSWORD
     Private mSixaFile As String = SIXAFILE
     ''' <summary>
@@ -55,8 +55,8 @@ Public Class MainWindow
         End Try
 
         mDicProperty = getProperty()
-        If Not mDicProperty.TryGetValue(EXCUTABLEPATH, mAspectCataNamePath) Then
-            mAspectCataNamePath = DEFALUT_EXCUTABLEPATH
+        If Not mDicProperty.TryGetValue(EXCUTABLEPATH, mWorkingPath) Then
+            mWorkingPath = DEFALUT_EXCUTABLEPATH
         End If
         If Not mDicProperty.TryGetValue(RESULTTYPE, mResultType) Then
             mResultType = DEFALUT_RESULTTYPE
@@ -72,19 +72,19 @@ Public Class MainWindow
         If mTimerInterval > MAX_TIMERDEFALUT Then
             mTimerInterval = MAX_TIMERDEFALUT
         End If
-        If Not Directory.Exists(mAspectCataNamePath) Then
-            MessageBox.Show("Please check the keyword " & mAspectCataNamePath & "in properties file.")
+        If Not Directory.Exists(mWorkingPath) Then
+            MessageBox.Show("Please check the keyword " & mWorkingPath & "in properties file.")
             Me.Close()
             Return
         End If
 
-        mGDLPath = mAspectCataNamePath & DEFALUT_GDLNAME
-        mInputPath = mAspectCataNamePath & SNAPTDEFALUT_ENCRYPTINPUTNAME
-        mOutputPath = mAspectCataNamePath & DEFALUT_ENCRYPTOUTPUTNAME
-        mDecryptOut = mAspectCataNamePath & DEFALUT_DECRYPTOUTPUTNAME
+        mGDLPath = mWorkingPath & DEFALUT_GDLNAME
+        mInputPath = mWorkingPath & SNAPTDEFALUT_ENCRYPTINPUTNAME
+        mOutputPath = mWorkingPath & DEFALUT_ENCRYPTOUTPUTNAME
+        mDecryptOut = mWorkingPath & DEFALUT_DECRYPTOUTPUTNAME
         InitializeComponent()
         LblMac.Content = ""
-        mIAbboMan = ObjectManagerFactory.CreateObjectManager(System800xA.GetCurrent())
+        mObjectManager = ObjectManagerFactory.CreateObjectManager(System800xA.GetCurrent())
         Dim sCheckHex As String = ""
 
         Try
@@ -142,26 +142,26 @@ Public Class MainWindow
         Else
             BtnStart.IsEnabled = True
         End If
-        Dim sConnection As String = LblMac.Content.ToString()
+        Dim sActivationText As String = LblMac.Content.ToString()
         Dim NewLineStr() As Char = New Char(0) {}
         NewLineStr(0) = System.Environment.NewLine
-        Dim strs() As String = sConnection.Split(NewLineStr)
-        Dim stCategory As String = ""
+        Dim strs() As String = sActivationText.Split(NewLineStr)
+        Dim sSection As String = ""
         mDicAspectCategory.Clear()
         For Each str As String In strs
             If str.Trim().StartsWith(SYSTEM_Name) Then
-                stCategory = SYSTEM_Name
+                sSection = SYSTEM_Name
             End If
             If (str.Trim().StartsWith(TITLE) Or (str.Trim().StartsWith(TITLE2))) Then
-                stCategory = ""
+                sSection = ""
             End If
             If str.Trim().StartsWith(DRIVE) Then
-                stCategory = DRIVE
+                sSection = DRIVE
             End If
             ' Inside the SYSTEM_Name section, a line ending in one of the listed flags adds a
             ' category. The key is the eight characters after the first, trimmed, and the value is
             ' the line's last character. Add throws on a repeated name, so names must be unique.
-            If (stCategory = SYSTEM_Name) Then
+            If (sSection = SYSTEM_Name) Then
                 If (str.Trim().EndsWith("1") Or str.Trim().EndsWith(CHI_BASE) Or str.Trim().EndsWith("2") Or str.Trim().EndsWith(Lang_Chi) Or str.Trim().EndsWith("3") Or str.Trim().EndsWith(Lang_German)) Then
 
                     ' Lines starting with "SW" are left-trimmed first, so the fixed offset is
@@ -177,7 +177,7 @@ Public Class MainWindow
             End If
             ' Lines in the DRIVE section fill Label2, Label1, Label3 and Label6 in that order, one
             ' per empty label. A SYSTEM_BLANK line clears all four so the next lines start over.
-            If (stCategory = DRIVE) Then
+            If (sSection = DRIVE) Then
 
                 If (str.Trim().StartsWith(SYSTEM_BLANK)) Then
 
@@ -284,7 +284,7 @@ Public Class MainWindow
         End If
         ' Only start the next export when SnapshotWindow has finished the previous one and the run
         ' is active.
-        If mSnapshotWindow.isDone And bInManualActivation Then
+        If mSnapshotWindow.isDone And bRunning Then
             mABBAspect = Nothing
 
             If mCkeckedAspectCategoryName <> "" Then
@@ -321,7 +321,7 @@ Public Class MainWindow
             End If
             ' Cleared before GetGraphic so later ticks wait until SnapshotWindow sets it again.
             mSnapshotWindow.isDone = False
-            mSnapshotWindow.GetGraphic(mABBObject, mABBAspect, mIAbboMan, mDicAspectCategory(mCkeckedAspectCategoryName))
+            mSnapshotWindow.GetGraphic(mABBObject, mABBAspect, mObjectManager, mDicAspectCategory(mCkeckedAspectCategoryName))
 
         End If
         mTimer = New DispatcherTimer()
@@ -370,7 +370,7 @@ Public Class MainWindow
 
     Private Sub ShowRunState()
 
-        If (Not bInManualActivation) Then
+        If (Not bRunning) Then
             BtnStart.Content = "Start"
             lblStop.Visibility = Visibility.Visible
             lblRunning.Visibility = Visibility.Hidden
@@ -383,7 +383,7 @@ Public Class MainWindow
     Private Sub ActiveGdl()
 
         ' Each call flips the flag: stopped becomes running and running becomes stopped.
-        bInManualActivation = Not bInManualActivation
+        bRunning = Not bRunning
         ShowRunState()
 
         If Not bMeetPurchased Then
@@ -433,7 +433,7 @@ Public Class MainWindow
 
 
         End If
-        If (bInManualActivation) Then
+        If (bRunning) Then
             StartChecking()
         End If
 
@@ -449,7 +449,7 @@ Public Class MainWindow
             Me.Close()
             Me.Close()
         Else
-            bInManualActivation = True
+            bRunning = True
             ShowRunState()
         End If
 
@@ -458,23 +458,23 @@ Public Class MainWindow
 
     Private Function getProperty() As Dictionary(Of String, String)
         Dim DicResult As New Dictionary(Of String, String)
-        Dim Sbuilder = ""
+        Dim sValue = ""
 
         ' Arguments are matched by lowercase prefix, and the value is taken at an offset after the
         ' first colon. The result type and interval are lowercased, but the path keeps its case.
         ' Giving the same argument twice makes Add throw.
         For Each a As String In System.Environment.GetCommandLineArgs()
             If (a.ToLower().StartsWith(COMMANDEND)) Then
-                Sbuilder = a.Substring(a.IndexOf(":") + ASPECTINDEX)
-                DicResult.Add(EXCUTABLEPATH, Sbuilder)
+                sValue = a.Substring(a.IndexOf(":") + ASPECTINDEX)
+                DicResult.Add(EXCUTABLEPATH, sValue)
             End If
             If (a.ToLower().StartsWith(COMMANDRESULT)) Then
-                Sbuilder = a.Substring(a.IndexOf(":") + TIMERINDEX).ToLower()
-                DicResult.Add(RESULTTYPE, Sbuilder)
+                sValue = a.Substring(a.IndexOf(":") + TIMERINDEX).ToLower()
+                DicResult.Add(RESULTTYPE, sValue)
             End If
             If (a.ToLower().StartsWith(COMMANDPATH)) Then
-                Sbuilder = a.Substring(a.IndexOf(":") + PATHINDEX).ToLower()
-                DicResult.Add(TIMERINTERVAL, Sbuilder)
+                sValue = a.Substring(a.IndexOf(":") + PATHINDEX).ToLower()
+                DicResult.Add(TIMERINTERVAL, sValue)
             End If
 
 
@@ -492,16 +492,15 @@ Public Class MainWindow
                 Return Nothing
             End If
             ' Is this file present in the directory of this app .exe?
-            Dim sxAArgumentExePath As String = System.Environment.GetEnvironmentVariable(INSTALLDIR) & CURRENTPATH
-            Dim sxAArgumentDriers As String = sxAArgumentExePath
-            sxAArgumentDriers = sxAArgumentDriers.Replace(ASPECTDRIERELNAME, ASPECTDRIERELPATH)
+            Dim sBinPath As String = System.Environment.GetEnvironmentVariable(INSTALLDIR) & CURRENTPATH
+            Dim sDriversPath As String = sBinPath.Replace(ASPECTDRIERELNAME, ASPECTDRIERELPATH)
             ' The drivers path is searched before the install path. The first matching DLL wins.
-            Dim listIncludePath = {sxAArgumentDriers, sxAArgumentExePath}
-            For Each PathIndex As String In listIncludePath
-                Dim sAargumentscriptPath As String = PathIndex & DEFALUT_DICPATH & assemblyName & ALLDLL
+            Dim listIncludePath = {sDriversPath, sBinPath}
+            For Each sIncludePath As String In listIncludePath
+                Dim sDllPath As String = sIncludePath & DEFALUT_DICPATH & assemblyName & ALLDLL
 
-                If File.Exists(sAargumentscriptPath) Then
-                    Return System.Reflection.Assembly.LoadFrom(sAargumentscriptPath)
+                If File.Exists(sDllPath) Then
+                    Return System.Reflection.Assembly.LoadFrom(sDllPath)
                 End If
             Next
 
@@ -519,24 +518,24 @@ Public Class MainWindow
 
         ' A Visible button clears the buffer, and this key is not recorded.
         If (BtnHide.Visibility = Visibility.Visible) Then
-            mPresskeyStringBuilder = ""
+            mPressedKeys = ""
 
         Else
             If e.Key >= Input.Key.A And e.Key <= Input.Key.Z Then
-                mPresskeyStringBuilder = mPresskeyStringBuilder & e.Key.ToString()
+                mPressedKeys = mPressedKeys & e.Key.ToString()
             End If
             If e.Key >= Input.Key.D0 And e.Key <= Input.Key.D9 Then
                 ' Digit keys are named D0..D9, so dropping the first character leaves the digit:
                 ' D5 gives "5".
-                mPresskeyStringBuilder = mPresskeyStringBuilder & e.Key.ToString().Substring(1)
+                mPressedKeys = mPressedKeys & e.Key.ToString().Substring(1)
             End If
             If e.Key >= Input.Key.NumPad0 And e.Key <= Input.Key.NumPad9 Then
                 ' Keypad keys are named NumPad0..NumPad9, so dropping six characters leaves the
                 ' digit: NumPad7 gives "7".
-                mPresskeyStringBuilder = mPresskeyStringBuilder & e.Key.ToString().Substring(6)
+                mPressedKeys = mPressedKeys & e.Key.ToString().Substring(6)
             End If
             ' The sequence only has to end the buffer, so earlier stray keys do not matter.
-            If mPresskeyStringBuilder.EndsWith(mStr2) Then
+            If mPressedKeys.EndsWith(mUnlockSequence) Then
                 BtnHide.Visibility = Visibility.Visible
                 BtnFileDecrypt.Visibility = Visibility.Visible
             Else
@@ -550,7 +549,7 @@ Public Class MainWindow
     Private Sub BtnHide_Click(sender As Object, e As RoutedEventArgs) Handles BtnHide.Click
         BtnHide.Visibility = Visibility.Hidden
         BtnFileDecrypt.Visibility = Visibility.Hidden
-        mPresskeyStringBuilder = ""
+        mPressedKeys = ""
     End Sub
 
     Private Sub BtnFileDecrypt_Click(sender As Object, e As RoutedEventArgs) Handles BtnFileDecrypt.Click
@@ -568,13 +567,13 @@ Public Class MainWindow
         End If
 
         Dim files() As String = Directory.GetFiles(mInputPath)
-        For Each File0 As String In files
-            DecyptString = mSnapshotWindow.Decrypt(File0, mPrivateKeyPath)
+        For Each sEncryptedFile As String In files
+            DecyptString = mSnapshotWindow.Decrypt(sEncryptedFile, mPrivateKeyPath)
             ' Each output file keeps the input file's name relative to mInputPath.
-            Dim frc As New StreamWriter(mDecryptOut & File0.Substring(mInputPath.Length), False)
-            frc.WriteLine(DecyptString)
-            frc.Close()
-            frc.Dispose()
+            Dim oWriter As New StreamWriter(mDecryptOut & sEncryptedFile.Substring(mInputPath.Length), False)
+            oWriter.WriteLine(DecyptString)
+            oWriter.Close()
+            oWriter.Dispose()
         Next
         Me.Cursor = Nothing
         MessageBox.Show("All files have been decrypted, please read from C:\test\SnapShotGDL\decryptFiles.")
@@ -596,7 +595,7 @@ Public Class MainWindow
 
         mABBAspects = Nothing
         ' The object manager and snapshot window are released when the window closes.
-        If Not mIAbboMan Is Nothing Then mIAbboMan.Dispose()
+        If Not mObjectManager Is Nothing Then mObjectManager.Dispose()
 
         If Not mSnapshotWindow Is Nothing Then mSnapshotWindow.Dispose()
 
