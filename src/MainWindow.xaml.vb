@@ -64,13 +64,13 @@ Public Class MainWindow
         If Not mDicProperty.TryGetValue(TIMERINTERVAL, mTimerInterval) Then
             mTimerInterval = DEFALUT_TIMERINTERVAL
         End If
-        ' Keep the interval within MIN_TIMERDEFALUT..MAX_TIMERDEFALUT whatever the command line
+        ' Keep the interval within MIN_TIMERINTERVAL..MAX_TIMERINTERVAL whatever the command line
         ' gave.
-        If mTimerInterval < MIN_TIMERDEFALUT Then
-            mTimerInterval = MIN_TIMERDEFALUT
+        If mTimerInterval < MIN_TIMERINTERVAL Then
+            mTimerInterval = MIN_TIMERINTERVAL
         End If
-        If mTimerInterval > MAX_TIMERDEFALUT Then
-            mTimerInterval = MAX_TIMERDEFALUT
+        If mTimerInterval > MAX_TIMERINTERVAL Then
+            mTimerInterval = MAX_TIMERINTERVAL
         End If
         If Not Directory.Exists(mWorkingPath) Then
             MessageBox.Show("Please check the keyword " & mWorkingPath & "in properties file.")
@@ -464,16 +464,16 @@ Public Class MainWindow
         ' first colon. The result type and interval are lowercased, but the path keeps its case.
         ' Giving the same argument twice makes Add throw.
         For Each a As String In System.Environment.GetCommandLineArgs()
-            If (a.ToLower().StartsWith(COMMANDEND)) Then
-                sValue = a.Substring(a.IndexOf(":") + ASPECTINDEX)
+            If (a.ToLower().StartsWith(COMMANDPATH)) Then
+                sValue = a.Substring(a.IndexOf(":") + PATHINDEX)
                 DicResult.Add(EXCUTABLEPATH, sValue)
             End If
             If (a.ToLower().StartsWith(COMMANDRESULT)) Then
-                sValue = a.Substring(a.IndexOf(":") + TIMERINDEX).ToLower()
+                sValue = a.Substring(a.IndexOf(":") + RESULTINDEX).ToLower()
                 DicResult.Add(RESULTTYPE, sValue)
             End If
-            If (a.ToLower().StartsWith(COMMANDPATH)) Then
-                sValue = a.Substring(a.IndexOf(":") + PATHINDEX).ToLower()
+            If (a.ToLower().StartsWith(COMMANDINTERVAL)) Then
+                sValue = a.Substring(a.IndexOf(":") + INTERVALINDEX).ToLower()
                 DicResult.Add(TIMERINTERVAL, sValue)
             End If
 
@@ -486,14 +486,14 @@ Public Class MainWindow
 
         Try
 
-            Dim assemblyName As String = args.Name.Split(FIRSTSPLIT)(SECONDINDEX)
+            Dim assemblyName As String = args.Name.Split(FIRSTSPLIT)(FIRSTINDEX)
             ' Names starting with ABB800xA are left to the runtime's normal probing.
             If (assemblyName.StartsWith(ABB800xA)) Then
                 Return Nothing
             End If
             ' Is this file present in the directory of this app .exe?
             Dim sBinPath As String = System.Environment.GetEnvironmentVariable(INSTALLDIR) & CURRENTPATH
-            Dim sDriversPath As String = sBinPath.Replace(ASPECTDRIERELNAME, ASPECTDRIERELPATH)
+            Dim sDriversPath As String = sBinPath.Replace(BINFOLDER, DRIVERSFOLDER)
             ' The drivers path is searched before the install path. The first matching DLL wins.
             Dim listIncludePath = {sDriversPath, sBinPath}
             For Each sIncludePath As String In listIncludePath

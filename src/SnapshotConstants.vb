@@ -17,20 +17,20 @@ Public Module SnapshotConstants
     Public Const ALLDLL As String = ".dll"
 
     ' Command line: -path:<folder> -result:<type> -interval:<milliseconds>.
-    Public Const COMMANDEND As String = "-path:"
+    Public Const COMMANDPATH As String = "-path:"
     Public Const COMMANDRESULT As String = "-result:"
-    Public Const COMMANDPATH As String = "-interval:"
-    Public Const ASPECTINDEX As Integer = 1
-    Public Const TIMERINDEX As Integer = 1
+    Public Const COMMANDINTERVAL As String = "-interval:"
     Public Const PATHINDEX As Integer = 1
+    Public Const RESULTINDEX As Integer = 1
+    Public Const INTERVALINDEX As Integer = 1
     Public Const EXCUTABLEPATH As String = "ExcutablePath"
     Public Const RESULTTYPE As String = "ResultType"
     Public Const TIMERINTERVAL As String = "TimerInterval"
     Public Const ENCRYPTION As String = "encryption"
     Public Const DEFALUT_RESULTTYPE As String = "manual"
     Public Const DEFALUT_TIMERINTERVAL As Integer = 2000
-    Public Const MIN_TIMERDEFALUT As Integer = 500
-    Public Const MAX_TIMERDEFALUT As Integer = 20000
+    Public Const MIN_TIMERINTERVAL As Integer = 500
+    Public Const MAX_TIMERINTERVAL As Integer = 20000
 
     ' Activation: every adapter address is tried, each followed by the fixed part of the key.
     Public Const ENCRYPTION_NUM As Integer = 0
@@ -48,10 +48,10 @@ Public Module SnapshotConstants
 
     ' Assembly lookup: the simple name of "Name, Version=...", and where the host keeps its own.
     Public Const FIRSTSPLIT As Char = ","c
-    Public Const SECONDINDEX As Integer = 0
+    Public Const FIRSTINDEX As Integer = 0
     Public Const ABB800xA As String = "ABB800xA"
     Public Const INSTALLDIR As String = "AFW_INSTALLDIR"
     Public Const CURRENTPATH As String = "\bin"
-    Public Const ASPECTDRIERELNAME As String = "\bin"
-    Public Const ASPECTDRIERELPATH As String = "\drivers"
+    Public Const BINFOLDER As String = "\bin"
+    Public Const DRIVERSFOLDER As String = "\drivers"
 End Module
