@@ -55,8 +55,8 @@ Public Class MainWindow
         End Try
 
         mDicProperty = getProperty()
-        If Not mDicProperty.TryGetValue(EXCUTABLEPATH, mWorkingPath) Then
-            mWorkingPath = DEFALUT_EXCUTABLEPATH
+        If Not mDicProperty.TryGetValue(WORKINGPATH, mWorkingPath) Then
+            mWorkingPath = DEFALUT_WORKINGPATH
         End If
         If Not mDicProperty.TryGetValue(RESULTTYPE, mResultType) Then
             mResultType = DEFALUT_RESULTTYPE
@@ -79,7 +79,7 @@ Public Class MainWindow
         End If
 
         mGDLPath = mWorkingPath & DEFALUT_GDLNAME
-        mInputPath = mWorkingPath & SNAPTDEFALUT_ENCRYPTINPUTNAME
+        mInputPath = mWorkingPath & DEFALUT_ENCRYPTINPUTNAME
         mOutputPath = mWorkingPath & DEFALUT_ENCRYPTOUTPUTNAME
         mDecryptOut = mWorkingPath & DEFALUT_DECRYPTOUTPUTNAME
         InitializeComponent()
@@ -466,7 +466,7 @@ Public Class MainWindow
         For Each a As String In System.Environment.GetCommandLineArgs()
             If (a.ToLower().StartsWith(COMMANDPATH)) Then
                 sValue = a.Substring(a.IndexOf(":") + PATHINDEX)
-                DicResult.Add(EXCUTABLEPATH, sValue)
+                DicResult.Add(WORKINGPATH, sValue)
             End If
             If (a.ToLower().StartsWith(COMMANDRESULT)) Then
                 sValue = a.Substring(a.IndexOf(":") + RESULTINDEX).ToLower()

@@ -3,9 +3,9 @@
 ''' </summary>
 Public Module SnapshotConstants
     ' Paths. The folder names end in a backslash, since they are joined with &.
-    Public Const DEFALUT_EXCUTABLEPATH As String = "C:\test\SnapShotGDL\"
+    Public Const DEFALUT_WORKINGPATH As String = "C:\test\SnapShotGDL\"
     Public Const DEFALUT_GDLNAME As String = "GDL\"
-    Public Const SNAPTDEFALUT_ENCRYPTINPUTNAME As String = "EncryptInput\"
+    Public Const DEFALUT_ENCRYPTINPUTNAME As String = "EncryptInput\"
     Public Const DEFALUT_ENCRYPTOUTPUTNAME As String = "EncryptOutput\"
     Public Const DEFALUT_DECRYPTOUTPUTNAME As String = "decryptFiles\"
     Public Const DEFALUT_TEMP As String = "Temp\"
@@ -23,7 +23,7 @@ Public Module SnapshotConstants
     Public Const PATHINDEX As Integer = 1
     Public Const RESULTINDEX As Integer = 1
     Public Const INTERVALINDEX As Integer = 1
-    Public Const EXCUTABLEPATH As String = "ExcutablePath"
+    Public Const WORKINGPATH As String = "WorkingPath"
     Public Const RESULTTYPE As String = "ResultType"
     Public Const TIMERINTERVAL As String = "TimerInterval"
     Public Const ENCRYPTION As String = "encryption"
